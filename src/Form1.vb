@@ -362,7 +362,7 @@ Public Class Form1
     End Function
     Function DeSerializeObject(ByVal What As Object) As Byte()
         Dim fsi As New FileStream("d:\edk_files\test.strm", FileMode.OpenOrCreate)
-        Dim Formatierer As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        Dim Formatierer As New Runtime.Serialization.Formatters.Binary.BinaryFormatter With {.Binder = New AvaloqDokumentWerteBinder}
         Try
             avqwerte = Formatierer.Deserialize(fsi)
         Finally

@@ -49,6 +49,13 @@ Public Class JobTests
             form.DeSerializeObject(Nothing)
             Dim formWerte As AvaloqDokumentWerte = GetType(Form1).GetField("avqwerte", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form)
             Assert.Equal("edk42", formWerte.Dokumentid)
+
+            ' A stream that holds a type an AvaloqDokumentWerte is not written with is not read.
+            werte.ADokumentwerte.Add(New Text.StringBuilder("fremd"))
+            Using file As New FileStream("d:\edk_files\test.strm", FileMode.Create)
+                Call New BinaryFormatter().Serialize(file, werte)
+            End Using
+            Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() form.DeSerializeObject(Nothing))
         End Using
     End Sub
 

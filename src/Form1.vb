@@ -246,7 +246,6 @@ Public Class AvaloqDokumentWerte
             Avq_extl_ref_dt.Columns.Add("avq_auth_extl_ref")
 
             If xmlFeldwerte.Count > 0 Then
-                Dim tz As Integer = 0
                 For Each xmlDokumentwert As Xml.XmlNode In xmlFeldwerte
                     Try
                         Dim Fieldname As String = xmlDokumentwert.SelectSingleNode("name").InnerText
@@ -289,7 +288,6 @@ Public Class AvaloqDokumentWerte
                     Catch ex As Exception
                         MsgBox(ex.Message)
                     End Try
-                    tz = tz + 1
                 Next
                 Me.ADokumentwerte = arrDoukmentWerte
             End If
@@ -309,7 +307,6 @@ Public Class AvaloqDokumentWerte
     End Function
     Function getAvaloqDokumentWertByName(ByVal aDokumentwerte As ArrayList, ByVal name As String, ByVal Techname As String) As AvaloqDokumentWert
         Try
-            Dim ergebnis As AvaloqDokumentWert = Nothing
             For i As Integer = 0 To aDokumentwerte.Count - 1
                 Dim objDW As AvaloqDokumentWert
 
@@ -318,7 +315,7 @@ Public Class AvaloqDokumentWerte
                     Return objDW
                 End If
             Next
-            Return ergebnis
+            Return Nothing
 
         Catch ex As Exception
         End Try
@@ -342,10 +339,9 @@ Public Class Form1
     Function SerializeObject(ByVal What As Object) As Byte()
         'Objekt bereitstellen
         Dim Datenstrom As New MemoryStream
-        Dim Daten As New BinaryWriter(Datenstrom)
         Dim Formatierer As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
         Try
-            Formatierer.Serialize(Daten.BaseStream, What)
+            Formatierer.Serialize(Datenstrom, What)
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -357,7 +353,7 @@ Public Class Form1
         fsi.Close()
 
         'Zurückgeben
-        Daten.Close()
+        Datenstrom.Close()
         Return Datenstrom.ToArray
     End Function
     Function DeSerializeObject(ByVal What As Object) As Byte()

@@ -187,7 +187,7 @@ Public Class AvaloqDokumentWerte
             m_avq_auth_extl_ref_dt = value
         End Set
     End Property
-    Function HeaderInfo(ByRef doc As XML.XmlDocument, ByVal xmlfile As String)
+    Function HeaderInfo(ByRef doc As Xml.XmlDocument, ByVal xmlfile As String)
         For Each knoten As Xml.XmlNode In doc.ChildNodes
             For Each knotein As Xml.XmlNode In knoten.ChildNodes
                 Select Case UCase(knotein.Name)
@@ -202,7 +202,7 @@ Public Class AvaloqDokumentWerte
                     Case "FANUMMER3"
                         Me.FANummer3 = knotein.InnerText
                     Case "ORDERNR"
-                        Me.Ordernr = knotein.InnerText.ToString
+                        Me.Ordernr = knotein.InnerText
                     Case "DOKUMENTTYPNR"
                         Me.Dokumenttypnr = knotein.InnerText
                     Case "DIREKTEERSTELLUNG"
